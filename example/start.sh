@@ -5,6 +5,9 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 port=${EXAMPLE_PORT:-8080} fcgi=${FASTCGI_PORT:-9001} site=$PWD/example run=$PWD/.run
 bash db/start.sh
+if [[ -f $run/nginx.master.pid ]] && kill -0 "$(cat "$run/nginx.master.pid")" 2>/dev/null; then
+  echo "The example: http://127.0.0.1:$port/"; exit 0
+fi
 dotnet build -nologo -v q example >/dev/null
 nohup fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:"$fcgi" > "$run/fastcgi.log" 2>&1 &
 echo $! > "$run/fastcgi.pid"

@@ -8,7 +8,7 @@ Namespace MyDBTools
     Public Class DBBaseTool
 
         ''' <summary> Name of the host's connection string </summary>
-        Public Const ConnectionName As String = "CDCTrl"
+        Private Const ConnectionName As String = "CDCTrl"
 
         ''' <summary> Parameters of a filter, handed to a DAL query </summary>
         Public Class ParameterCollection
