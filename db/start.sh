@@ -15,7 +15,7 @@ if ! psql -d postgres -tAc "select 1 from pg_database where datname='trlmixpay'"
   psql -q -v ON_ERROR_STOP=1 -d trlmixpay -f db/schema.sql
 fi
 if ! { [[ -f .run/sqlserver.pid ]] && kill -0 "$(cat .run/sqlserver.pid)" 2>/dev/null; }; then
-  dotnet build -nologo -v q stubs/SqlServer >/dev/null
+  dotnet build -nologo -v q -clp:ErrorsOnly stubs/SqlServer
   nohup dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll > .run/sqlserver.log 2>&1 &
   echo $! > .run/sqlserver.pid
 fi

@@ -8,7 +8,7 @@ bash db/start.sh
 if [[ -f $run/nginx.master.pid ]] && kill -0 "$(cat "$run/nginx.master.pid")" 2>/dev/null; then
   echo "The example: http://127.0.0.1:$port/"; exit 0
 fi
-dotnet build -nologo -v q example >/dev/null
+dotnet build -nologo -v q -clp:ErrorsOnly example
 nohup fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:"$fcgi" > "$run/fastcgi.log" 2>&1 &
 echo $! > "$run/fastcgi.pid"
 cat > "$run/nginx.conf" <<CONF

@@ -52,8 +52,8 @@ Namespace DB.CDCTrl.DAT
     ''' <summary> What both tables of a voucher's travel line share </summary>
     Friend Module TableTool
 
-        ''' <summary> Filter of one voucher's rows after acmYear=@parAcmYear </summary>
-        Friend Const VoucherFilter As String = " And acmNo=@parAcmNo And IsNull(acmNo1,0)=@parAcmNo1 And acpPayYear=@parAcpPayYear And acpPayNoPrv=@parAcpPayNoPrv"
+        ''' <summary> Filter of one voucher's rows, with the parameters of VoucherParams </summary>
+        Friend Const VoucherFilter As String = " acmYear=@parAcmYear And acmNo=@parAcmNo And IsNull(acmNo1,0)=@parAcmNo1 And acpPayYear=@parAcpPayYear And acpPayNoPrv=@parAcpPayNoPrv"
 
         Friend Function VoucherParams(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNoPrv As Integer) As List(Of SqlParameter)
             Return New List(Of SqlParameter) From {
@@ -119,7 +119,7 @@ Namespace DB.CDCTrl.DAT.DAL
         Public Shared Sub DeleteData(ByVal acmYear As Integer, ByVal acmNo As Integer, ByVal acmNo1 As Integer, ByVal acpPayYear As Integer,
                                      ByVal acpPayNoPrv As Integer, ByVal updDate As String, ByVal updUser As String, Optional ByVal cmd As SqlCommand = Nothing,
                                      Optional ByVal cn As SqlConnection = Nothing, Optional ByVal trans As SqlTransaction = Nothing)
-            DBRun.Execute("Delete From actPayTrl Where acmYear=@parAcmYear" & TableTool.VoucherFilter,
+            DBRun.Execute("Delete From actPayTrl Where" & TableTool.VoucherFilter,
                           TableTool.VoucherParams(acmYear, acmNo, acmNo1, acpPayYear, acpPayNoPrv), trans)
         End Sub
 
@@ -145,7 +145,7 @@ Namespace DB.CDCTrl.DAT.DAL
         Public Shared Sub DeleteMixPayData(ByVal acmYear As Integer, ByVal acmNo As Integer, ByVal acmNo1 As Integer, ByVal acpPayYear As Integer,
                                            ByVal acpPayNoPrv As Integer, Optional ByVal cmd As SqlCommand = Nothing,
                                            Optional ByVal cn As SqlConnection = Nothing, Optional ByVal trans As SqlTransaction = Nothing)
-            DBRun.Execute("Delete From actPayDtlTrl Where acmYear=@parAcmYear" & TableTool.VoucherFilter,
+            DBRun.Execute("Delete From actPayDtlTrl Where" & TableTool.VoucherFilter,
                           TableTool.VoucherParams(acmYear, acmNo, acmNo1, acpPayYear, acpPayNoPrv), trans)
         End Sub
 

@@ -10,7 +10,7 @@ Namespace DB.ExchangeRate.DAT
 
         ''' <summary> The rate rows of that voucher's travel line, found through actPayTrl </summary>
         Public Shared Function GetSelectDT(ByVal acmYear As Integer, ByVal acmNo As Integer, ByVal acmNo1 As Integer, ByVal acpPayYear As Integer, ByVal acpPayNoPrv As Integer) As DataTable
-            Return DBRun.Fill("Select * From actPayTrlExchangeRate Where acmYear=@parAcmYear And acpTrlNo In (Select acpTrlNo From actPayTrl Where acmYear=@parAcmYear" &
+            Return DBRun.Fill("Select * From actPayTrlExchangeRate Where acmYear=@parAcmYear And acpTrlNo In (Select acpTrlNo From actPayTrl Where" &
                               TableTool.VoucherFilter & ")", TableTool.VoucherParams(acmYear, acmNo, acmNo1, acpPayYear, acpPayNoPrv), Nothing)
         End Function
 

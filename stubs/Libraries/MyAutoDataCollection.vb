@@ -12,7 +12,7 @@ Namespace MyAutoDataCollection
 
             ''' <summary> Adds one row collected from the controls of the container; a blank value is DBNull </summary>
             Public Shared Sub CollectData(ByVal parContainer As Control, ByVal parDT As DataTable)
-                parDT.Rows.Add(NewCollectedRow(parContainer, parDT, "ctl_"))
+                parDT.Rows.Add(NewCollectedRow(parContainer, parDT))
             End Sub
 
             ''' <summary> Puts each column's value into its control ("" for DBNull) </summary>
@@ -20,10 +20,10 @@ Namespace MyAutoDataCollection
                 SetRowToCtrl(parContainer, parRow, "ctl_")
             End Sub
 
-            Friend Shared Function NewCollectedRow(ByVal parContainer As Control, ByVal parDT As DataTable, ByVal parPrefix As String) As DataRow
+            Friend Shared Function NewCollectedRow(ByVal parContainer As Control, ByVal parDT As DataTable) As DataRow
                 Dim objRow As DataRow = parDT.NewRow()
                 For Each objCol As DataColumn In parDT.Columns
-                    Dim objValue As Object = ObjCtrlTool.GetCtrlVal(parContainer, parPrefix & objCol.ColumnName)
+                    Dim objValue As Object = ObjCtrlTool.GetCtrlVal(parContainer, "ctl_" & objCol.ColumnName)
                     If objValue Is Nothing OrElse objValue.ToString() = "" Then
                         objRow(objCol) = DBNull.Value
                     Else
@@ -47,7 +47,7 @@ Namespace MyAutoDataCollection
             Public Shared Sub CollectData(ByVal parGrid As GridView, ByVal parDT As DataTable, ByVal parDelID As String)
                 For Each objGridRow As GridViewRow In parGrid.Rows
                     If Not True.Equals(ObjCtrlTool.GetCtrlVal(objGridRow, parDelID)) Then
-                        parDT.Rows.Add(SingleData.NewCollectedRow(objGridRow, parDT, "ctl_"))
+                        parDT.Rows.Add(SingleData.NewCollectedRow(objGridRow, parDT))
                     End If
                 Next
             End Sub
