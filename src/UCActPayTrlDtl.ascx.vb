@@ -201,7 +201,7 @@ Partial Public Class UCActPayTrlDtl
         objCtrlParams.Add(actPayTrl.TableDBParameter.acmNo(parAcmNo))
         objCtrlParams.Add(GetSqlParameter("@parAcmNo1", parAcmNo1, SmallInt))
         objCtrlParams.Add(actPayTrl.TableDBParameter.acpPayYear(parAcpPayYear))
-        objCtrlParams.Add(actPayTrl.TableDBParameter.acpPayNoPrv(acpPayNoPrv))
+        objCtrlParams.Add(actPayTrl.TableDBParameter.acpPayNoPrv(parAcpPayNoPrv))
 
         '取得資料庫所要編輯的資料
         Return DAL.ActPayDtlTrl.GetSelectDT(intSystemYear, intAcmDocNo, intAcmNoStar, intAcmNoEnd, sqlFilter:=strFilter, parameters:=objCtrlParams, cmd:=objSqlCmd, cn:=objSqlCn, trans:=objSqlTrans)
@@ -691,6 +691,7 @@ Partial Public Class UCActPayTrlDtl
                 ' carries the current voucher keys before insert.
                 ObjRow("acmYear") = AcmYear
                 ObjRow("acmNo") = AcmNo
+                ObjRow("acmNo1") = AcmNo1
                 ObjRow("acpPayYear") = acpPayYear
                 ObjRow("acpPayNoPrv") = acpPayNoPrv
                 ObjRow("acpTrlNo") = AcpTrlNo
@@ -707,9 +708,10 @@ Partial Public Class UCActPayTrlDtl
         Catch ex As Exception
             If blnRollBack Then
                 parTrans.Rollback()
-                ' When this method owns the transaction, the error is only shown, not raised, so
-                ' the calling method carries on.
+                ' When this method owns the transaction, the error is shown and raised again, so
+                ' SaveData stops before the rate and the switch to Detail.
                 WebMsgBox.Show(ex.Message)
+                Throw
             Else
                 Throw ex
             End If
@@ -784,6 +786,7 @@ Partial Public Class UCActPayTrlDtl
             If blnRollBack Then
                 parTrans.Rollback()
                 WebMsgBox.Show(ex.Message)
+                Throw
             Else
                 Throw ex
             End If

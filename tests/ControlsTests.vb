@@ -86,6 +86,17 @@ Public Class ControlsTests
     End Sub
 
     <Fact>
+    Public Sub Add_StoresTheExpenseLinesUnderTheSubAccountGivenAtSave()
+        Clear(10)
+        Dim objPage As Browser = New Browser(10).Click("BtnAdd")
+        objPage.Click("BtnSave", "TxtAcmNo1", "1", Row(1, "acdTrlStay"), "700")
+        Assert.Empty(objPage.Alerts())
+        objPage = New Browser(10).Click("BtnView", "TxtAcmNo1", "1")
+        Assert.Equal(1, objPage.RowCount())
+        Assert.Equal("700.00", objPage.Value(Row(1, "acdMoney")))
+    End Sub
+
+    <Fact>
     Public Sub AddRows_AddsTheQuantityOrCopiesOfTheLastLine()
         Clear(3)
         Dim objPage As Browser = New Browser(3).Click("BtnAdd").Click("UCDtl$BtnAddRow", "UCDtl$TBRowQty", "2", Row(1, "acdTrlStay"), "500")
