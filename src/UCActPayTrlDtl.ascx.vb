@@ -239,12 +239,6 @@ Partial Public Class UCActPayTrlDtl
     ''' 顯示匯率資料
     ''' </summary>
     Private Sub ShowExchangeRateData()
-        Dim AcmYear As Integer = Me.AcmYear
-        Dim AcmNo As Integer = Me.AcmNo
-        Dim AcmNo1 As Integer = Me.AcmNo1
-        Dim acpPayYear As Integer = Me.acpPayYear
-        Dim acpPayNoPrv As Integer = Me.acpPayNoPrv
-
         Dim ActPayTrlExchangeRateDT As DataTable = actPayTrlExchangeRateFun.GetSelectDT(AcmYear, AcmNo, AcmNo1, acpPayYear, acpPayNoPrv)
 
         ' With no rate row the field is left blank.
